@@ -246,7 +246,7 @@ Public Class mFrmMT0904A
             With .CntHP
                 .mcntHP_Init()
                 .mcntHP_NAME(0) = gHeaderTitle   'プログラム名
-                .mcntHP_NAME(1) = gstrName
+                .mcntHP_NAME(1) = gstrIni名称
                 .mcntHP_NAME(2) = gstrVER
                 .mcntHP_NAME(3) = "店舗番号:"
                 .mcntHP_NAME(4) = Format(gintIni店舗, "####0")
@@ -432,10 +432,10 @@ Public Class mFrmMT0904A
                         MsgBox(.mstrMsg_1)
                     End If
                 End With
-                ' A file that cannot be read shows message 90 and closes the form. Item data is
-                ' not filled in that case.
+                ' A file that cannot be read shows message 90 and ends the program (Close during
+                ' Load does not stop the form from showing under Mono). Item data is not filled.
                 sr.Close()
-                Me.Close()
+                End
             End Try
         Else
             subXML_NoFile()
@@ -786,7 +786,7 @@ Public Class mFrmMT0904A
                 If .gudt項目Data(1).mintFlag = 1 Then
                     .txt店舗From.Focus()
                 Else
-                    .txt年月日From.Focus()
+                    .txt年月From.Focus()
                 End If
             Else
                 .txt日付From.Focus()
@@ -1024,9 +1024,9 @@ Public Class mFrmMT0904A
                     ' the settings XML.
                     glngIni担当者 = .glngIni担当者
 
-                    ' The dialog closes first, then this hidden main form, which ends the program.
+                    ' The dialog closes first; Shown then closes this hidden main form, which ends the
+                    ' program (closing it here, inside the dialog's loop, leaves Mono's main loop running).
                     CType(gFrmプリント範囲, Form).Close()
-                    Me.Close()
 
                 Case 5  '表示
                     If Fnc実行条件チェック() = True Then

@@ -1,0 +1,17 @@
+#!/bin/bash
+# Stand-in for the system's Oracle database: Debian's PostgreSQL on localhost. Starts the server,
+# makes the role and database named in src/INI/初期設定.xml (mt0904a), loads the schema and the
+# messages (src/MT0904A.sql) and the sample data (stubs/sample.sql). Run again to start afresh.
+set -e
+here=$(cd "$(dirname "$0")" && pwd)
+ver=$(ls /etc/postgresql | sort -n | tail -1)
+pg_ctlcluster "$ver" main status >/dev/null 2>&1 || pg_ctlcluster "$ver" main start
+su postgres -c "psql -q -v ON_ERROR_STOP=1" <<'SQL'
+SET client_min_messages = warning;
+DROP DATABASE IF EXISTS mt0904a;
+DROP ROLE IF EXISTS mt0904a;
+CREATE ROLE mt0904a LOGIN PASSWORD 'mt0904a';
+CREATE DATABASE mt0904a OWNER mt0904a ENCODING 'UTF8' TEMPLATE template0;
+SQL
+PGPASSWORD=mt0904a psql -q -h localhost -U mt0904a -d mt0904a -v ON_ERROR_STOP=1 \
+  -f "$here/../src/MT0904A.sql" -f "$here/sample.sql"
