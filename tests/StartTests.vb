@@ -168,6 +168,7 @@ Public Class StartTests
         Ui(Sub()
                Controls(frm).OfType(Of TextBox).First().Text = "123"
                Controls(frm).OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+               CloseAndDispose(frm)
            End Sub)
         WaitFor(Function() gFrmプリント範囲.CntHP.mcntHP_NAME(8) = "00123")
         Press(1)

@@ -54,10 +54,12 @@ Public Module TestApp
     '----------------------------------------------------------------------------
     ' The program's files and data as a fresh checkout has them, then Main on its own thread
     '----------------------------------------------------------------------------
-    Public Sub Start(Optional ByVal strScreen As String = Nothing)
-        File.Copy(Path.Combine(Folder, "..", "..", "..", "..", "src", "INI", "初期設定.xml"), IniFile, True)
-        File.Delete(ScreenFile)
-        If strScreen IsNot Nothing Then File.WriteAllText(ScreenFile, strScreen, Text.Encoding.GetEncoding("Shift_JIS"))
+    Public Sub Start(Optional ByVal strScreen As String = Nothing, Optional ByVal blnFresh As Boolean = True)
+        If blnFresh Then
+            File.Copy(Path.Combine(Folder, "..", "..", "..", "..", "src", "INI", "初期設定.xml"), IniFile, True)
+            File.Delete(ScreenFile)
+            If strScreen IsNot Nothing Then File.WriteAllText(ScreenFile, strScreen, Text.Encoding.GetEncoding("Shift_JIS"))
+        End If
         If gFrmプリント範囲 Is Nothing Then
             ' a second start in the same process: the globals as the module first made them
             mcnnMate = New NpgsqlConnection
@@ -161,10 +163,16 @@ Public Module TestApp
         Dim frm As Form = WaitDialog(Function(f) f.GetType().Name = "MessageBoxForm")
         Return Ui(Function()
                       Dim str As String = CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm))
-                      frm.Close()
+                      CloseAndDispose(frm)
                       Return str
                   End Function)
     End Function
+
+    ' Mono's message and input boxes are left to the finalizer, whose Dispose may crash the process
+    Public Sub CloseAndDispose(ByVal frm As Form)
+        frm.Close()
+        gFrmプリント範囲.BeginInvoke(New Action(AddressOf frm.Dispose))
+    End Sub
 
     Public Function FooterMessage() As String
         Return Ui(Function() Controls(gFrmプリント範囲.CntFP).OfType(Of Label)().First().Text)
