@@ -15,6 +15,8 @@ Public Class Frm買掛売掛明細
     Public gblnFrmDisp As Boolean
     Public gblnCancel As Boolean
     Public gudtOutTable_1 As New DataTable
+    Private mintKAURKAN_Tenpo As Integer        '売掛範囲の自店舗・端末（削除時に受け取る）
+    Private mintKAURKAN_Tanmatsu As Integer
 
     Public gParaヒント(10) As Paraヒント
     Public gPara基本(10) As Para基本
@@ -148,9 +150,6 @@ Public Class Frm買掛売掛明細
         cmd.Parameters.AddWithValue("TANMATSU", mintKAURKAN_Tanmatsu)
         Return cmd
     End Function
-
-    Private mintKAURKAN_Tenpo As Integer
-    Private mintKAURKAN_Tanmatsu As Integer
 
     '----------------------------------------------------------------------------
     ' 機能：売掛範囲(KAURKAN)のこの店舗・端末分を削除

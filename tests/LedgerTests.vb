@@ -132,6 +132,22 @@ Public Class LedgerTests
         Directory.Delete(mstrCsv & ".d.csv")
     End Sub
 
+    ' A query that fails sets gblnCancel, and the caller shows its error message
+    <Fact>
+    Public Sub QueryFailure_ShowsTheErrorMessage()
+        If Not InProgram() Then Return
+        Start()
+        Ui(Sub() gFrmプリント範囲.chk2_1.Checked = True)
+        Sql("ALTER TABLE URTZM RENAME TO URTZM_X")
+        Try
+            Press(8)
+            Assert.Equal("エラーが発生しましたので、処理を中止してください。", AnswerMsgBox())
+            Assert.True(gFrm買掛売掛明細.gblnCancel)
+        Finally
+            Sql("ALTER TABLE URTZM_X RENAME TO URTZM")
+        End Try
+    End Sub
+
     ' After a saved CSV, F1 keeps its folder; with CSV_WRITE_Last 1 the next dialog opens there
     <Fact>
     Public Sub F8_LastFolderIsKept()
