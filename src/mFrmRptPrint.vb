@@ -36,6 +36,9 @@ Public Class mFrmRptPrint
                 Me.Text = gstrPGMID & gHeaderTitle.Trim
                 Me.Size = New Size(1000, 720)
                 Me.KeyPreview = True
+                ' Mono のプレビューは用紙の向きを見ないので、横長の用紙で表示する
+                mdocPrint.DefaultPageSettings.Landscape = False
+                mdocPrint.DefaultPageSettings.PaperSize = New PaperSize("A4", 1169, 827)
                 Dim btn As New Button With {.Text = "F1 閉じる", .Dock = DockStyle.Bottom, .Height = 32}
                 AddHandler btn.Click, Sub() Me.Close()
                 Me.Controls.Add(New PrintPreviewControl With {.Document = mdocPrint, .Dock = DockStyle.Fill, .AutoZoom = True,
@@ -144,10 +147,15 @@ Public Class mFrmRptPrint
     End Sub
 
     Private Sub mdocPrint_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs) Handles mdocPrint.PrintPage
-        e.Graphics.PageUnit = GraphicsUnit.Point
+        If gintPrintType = 1 Then
+            ' プレビューは 1/100 インチの用紙へ pt を縮尺して描く（Mono のプレビューは Point 単位を縮尺しない）
+            e.Graphics.ScaleTransform(100 / 72, 100 / 72)
+        Else
+            e.Graphics.PageUnit = GraphicsUnit.Point
+        End If
         subPage_Draw(mintPrintPage,
             Sub(strText, sngX, sngY, blnRight, sngSize)
-                Using fnt As New Font(mstrFont, sngSize, GraphicsUnit.Point),
+                Using fnt As New Font(mstrFont, sngSize, GraphicsUnit.World),
                       sf As New StringFormat With {.Alignment = If(blnRight, StringAlignment.Far, StringAlignment.Near)}
                     e.Graphics.DrawString(strText, fnt, Brushes.Black, sngX, sngY, sf)
                 End Using
