@@ -29,15 +29,13 @@ Public Class mFrmRptPrint
         sub帳票_Make()
         mdocPrint.DocumentName = gHeaderTitle.Trim
         mdocPrint.PrinterSettings.PrinterName = FncPrinter_Get()
-        mdocPrint.DefaultPageSettings.Landscape = True
 
         Select Case gintPrintType
             Case 1
                 Me.Text = gstrPGMID & gHeaderTitle.Trim
                 Me.Size = New Size(1000, 720)
                 Me.KeyPreview = True
-                ' Mono のプレビューは用紙の向きを見ないので、横長の用紙で表示する
-                mdocPrint.DefaultPageSettings.Landscape = False
+                ' Mono のプレビューは用紙の向きを見ないので、横長の用紙（1/100 インチ）で表示する
                 mdocPrint.DefaultPageSettings.PaperSize = New PaperSize("A4", 1169, 827)
                 Dim btn As New Button With {.Text = "F1 閉じる", .Dock = DockStyle.Bottom, .Height = 32}
                 AddHandler btn.Click, Sub() Me.Close()
@@ -45,6 +43,7 @@ Public Class mFrmRptPrint
                                 .Columns = Math.Min(3, mlstPage.Count), .Rows = (mlstPage.Count + 2) \ 3})
                 Me.Controls.Add(btn)
             Case 2
+                mdocPrint.DefaultPageSettings.Landscape = True
                 mdocPrint.PrintController = New StandardPrintController
                 mdocPrint.Print()
                 Me.Close()
