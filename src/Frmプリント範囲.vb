@@ -242,8 +242,7 @@ Public Class Frmプリント範囲
                 If strData Like "########" Then strData = Format(CInt(strData), "0000/00/00")
                 blnOK = strData Like "####/##/##" AndAlso IsDate(strData)
             Case Else
-                blnOK = strData Like "#*" AndAlso IsNumeric(strData) AndAlso CDec(strData) = Int(CDec(strData)) AndAlso
-                        CDec(strData) >= gudt項目Data(intI).mlngInitFrom AndAlso CDec(strData) <= gudt項目Data(intI).mlngInitTo
+                blnOK = FncNum_Check(strData, gudt項目Data(intI).mlngInitFrom, gudt項目Data(intI).mlngInitTo)
         End Select
 
         If blnOK Then
@@ -253,6 +252,12 @@ Public Class Frmプリント範囲
             CntFP.cntsubFP_Disp(5)
         End If
         Return blnOK
+    End Function
+
+    ' 整数で lngFrom～lngTo の内か
+    Private Function FncNum_Check(ByVal strData As String, ByVal lngFrom As Long, ByVal lngTo As Long) As Boolean
+        Return strData Like "#*" AndAlso IsNumeric(strData) AndAlso CDec(strData) = Int(CDec(strData)) AndAlso
+               CDec(strData) >= lngFrom AndAlso CDec(strData) <= lngTo
     End Function
 
     ' 表示中の全項目をチェックし、最初の誤りへ移動
@@ -361,7 +366,7 @@ Public Class Frmプリント範囲
     Private Sub sub担当者_Input()
         Dim strData As String = InputBox("担当者番号を入力してください。（0～99999）", Me.Text, Format(glngIni担当者, "00000")).Trim
         If strData = "" Then Exit Sub
-        If strData Like "#*" AndAlso IsNumeric(strData) AndAlso Val(strData) >= 0 AndAlso Val(strData) <= 99999 AndAlso Val(strData) = Int(Val(strData)) Then
+        If FncNum_Check(strData, 0, 99999) Then
             glngIni担当者 = CLng(strData)
             CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "00000")
             CntHP.mcntHP_Disp()
