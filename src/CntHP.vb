@@ -11,7 +11,6 @@ Public Class CntHP
         Me.Height = 56
         Me.BackColor = Color.Navy
         Me.ForeColor = Color.White
-        Me.DoubleBuffered = True
         mcntHP_Init()
     End Sub
 

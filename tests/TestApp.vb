@@ -18,8 +18,16 @@ Public Module TestApp
     Private mblnChild As Boolean
     Private mthdProgram As Thread
 
+    ' Ends without running finalizers: under Mono, finalizing the forms' offscreen buffers at exit
+    ' can crash the process after the test has passed
+    <Runtime.InteropServices.DllImport("libc")>
+    Private Sub _exit(ByVal intCode As Integer)
+    End Sub
+
     Public Sub Main(ByVal args() As String)
-        Environment.Exit(RunChild(args))
+        Dim intCode As Integer = RunChild(args)
+        Console.Out.Flush()
+        _exit(intCode)
     End Sub
 
     Private Function RunChild(ByVal args() As String) As Integer
