@@ -265,6 +265,7 @@ Public Class Frmプリント範囲
         For intI As Integer = 1 To mintItemMax
             For Each txt As NnsTextBox.NnsTextBox In {mtxtFrom(intI), mtxtTo(intI)}
                 If txt.Visible AndAlso txt.Enabled AndAlso Not FncItem_Check(txt) Then
+                    mblnERR_On = True           '移動先の案内で入力エラーを消さない
                     txt.Focus()
                     Return False
                 End If
@@ -307,7 +308,7 @@ Public Class Frmプリント範囲
     End Sub
 
     '----------------------------------------------------------------------------
-    ' 機能：キー操作　Enter は次項目へ、F1～F12（Shift で 13～24）は機能へ
+    ' 機能：キー操作　Enter は次項目へ、F1～F12（Shift で 13～24）は機能へ（入力中の項目を離れてから）
     '----------------------------------------------------------------------------
     Private Sub Frmプリント範囲_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.ShiftKey AndAlso Not CntFP.mcntFPblnShift Then
@@ -315,6 +316,7 @@ Public Class Frmプリント範囲
             CntFP.cntsubFP_Disp(1)
         ElseIf e.KeyCode >= Keys.F1 AndAlso e.KeyCode <= Keys.F12 Then
             e.Handled = True
+            CntFP.Controls.OfType(Of Button)().ElementAt(e.KeyCode - Keys.F1).Focus()  'ボタンのクリックと同じく入力中の項目を離れる
             subFkey(e.KeyCode - Keys.F1 + 1 + If(e.Shift, 12, 0))
         ElseIf e.KeyCode = Keys.Enter AndAlso TypeOf Me.ActiveControl Is NnsTextBox.NnsTextBox Then
             e.SuppressKeyPress = True

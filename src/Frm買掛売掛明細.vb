@@ -40,7 +40,7 @@ Public Class Frm買掛売掛明細
     End Structure
 
     ' gPara基本 の番号ごとの列（"" は未使用）と出力名
-    Private ReadOnly mstr基本列() As String = {"", "T.KUBN", "COALESCE(T.TENPO, K.TENPO)", "", "K.KYAKU", "T.DENP", "T.REGNO", "", "T.DKUBN", "T.SDATE", "M.GYO"}
+    Private ReadOnly mstr基本列() As String = {"", "T.KUBN", "P.TENPO", "", "K.KYAKU", "T.DENP", "T.REGNO", "", "T.DKUBN", "T.SDATE", "M.GYO"}
     Private ReadOnly mstr基本名() As String = {"", "GKUBN", "GTENPO", "", "GKAYKU", "GDENP", "GREGNO", "", "GDKUBN", "GDATE", "GGYO"}
 
     Private mlblMsg As New Label With {.Text = "集計中です。", .Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
@@ -136,10 +136,10 @@ Public Class Frm買掛売掛明細
                           "SUM(M.URI_ZEINUKI) AS ""UR_URTZM_URI_ZEINUKI"", SUM(M.HENPIN_ZEINUKI) AS ""UR_URTZM_HENPIN_ZEINUKI""")
         End If
 
-        ' 前残は売掛範囲の全得意先を出す（伝票の無い得意先は自店舗・残高 0）
+        ' 前残は売掛範囲の全得意先を店舗範囲の店舗(TENPO)毎に出す（伝票の無い店舗は残高 0）
         cmd.CommandText = "SELECT " & strHint & String.Join(", ", lstSelect) &
-            " FROM KAURKAN K" & If(gPara取得(51).blnGetFlag, " LEFT", "") & " JOIN URTZT T ON T.KAISYA = K.KAISYA AND T.KYAKU = K.KYAKU" &
-            " AND T.TENPO BETWEEN K.TENPO_S AND K.TENPO_E" &
+            " FROM KAURKAN K JOIN TENPO P ON P.KAISYA = K.KAISYA AND P.TENPO BETWEEN K.TENPO_S AND K.TENPO_E" &
+            If(gPara取得(51).blnGetFlag, " LEFT", "") & " JOIN URTZT T ON T.KAISYA = K.KAISYA AND T.KYAKU = K.KYAKU AND T.TENPO = P.TENPO" &
             If(gPara取得(51).blnGetFlag, " AND T.SDATE < K.DATE_S", " AND T.SDATE BETWEEN K.DATE_S AND K.DATE_E") & strWhere &
             If(blnMeisai, " JOIN URTZM M ON M.KAISYA = T.KAISYA AND M.TENPO = T.TENPO AND M.SDATE = T.SDATE AND M.REGNO = T.REGNO AND M.DENP = T.DENP", "") &
             " WHERE K.KAISYA = @KAISYA AND K.TENPO = @TENPO AND K.TANMATSU = @TANMATSU" &

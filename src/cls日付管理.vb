@@ -34,10 +34,15 @@ Public Class cls日付管理
             mintStart月日付 = Fnc日付(dtmStart)
             mintEnd月日付 = Fnc日付(dtmEnd.AddMonths(1).AddDays(-1))
         Else
-            mintStart月日付 = Fnc日付(dtmStart.AddMonths(-1).AddDays(mint締日))
-            mintEnd月日付 = Fnc日付(dtmEnd.AddDays(mint締日 - 1))
+            mintStart月日付 = Fnc日付(Fnc締日付(dtmStart.AddMonths(-1)).AddDays(1))
+            mintEnd月日付 = Fnc日付(Fnc締日付(dtmEnd))
         End If
         Return True
+    End Function
+
+    ' その月の締日（締日が月の日数を超える月は末日）
+    Private Function Fnc締日付(ByVal dtm As Date) As Date
+        Return DateSerial(dtm.Year, dtm.Month, Math.Min(mint締日, Date.DaysInMonth(dtm.Year, dtm.Month)))
     End Function
 
     ' 締日を過ぎた日は翌月度

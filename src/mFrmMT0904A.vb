@@ -356,8 +356,8 @@ Public Class mFrmMT0904A
             ' through the handlers added above.
             .ShowDialog()
 
-            ' This form is disabled and tiny and serves only as the host. Closing it when the
-            ' dialog returns ends the application.
+            ' This form is tiny and serves only as the host; the dialog's modal loop disables it
+            ' while the screen is open. Closing it when the dialog returns ends the application.
             Me.Close() 'メイン画面を閉じる
         End With
 

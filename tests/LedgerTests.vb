@@ -72,6 +72,16 @@ Public Class LedgerTests
         Assert.Equal({"1003:20261111-20261125"}, Periods())
         Csv("10", "", "", False, True, False)
         Assert.Equal({"1003:20261026-20261110"}, Periods())
+        ' 31 typed and F8 pressed at once: the key leaves the field first, so 31 becomes 99
+        File.Delete(mstrCsv)
+        Ui(Sub()
+               gFrmプリント範囲.txtレポートFrom.Focus()
+               gFrmプリント範囲.txtレポートFrom.Text = "31"
+           End Sub)
+        Key(Keys.F8)
+        AnswerSave(mstrCsv)
+        WaitFor(Function() FooterMessage() = "処理を終了しました。")
+        Assert.Equal({"1001", "1005", "1006"}, File.ReadAllLines(mstrCsv, Encoding.GetEncoding("Shift_JIS")).Skip(2).Select(Function(l) l.Split(","c)(2)).Distinct().ToArray())
     End Sub
 
     Private Sub Customers(ByVal strFrom As String, ByVal strTo As String)
@@ -89,7 +99,7 @@ Public Class LedgerTests
         Return dtb.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray()
     End Function
 
-    ' 取引有のみ drops customers with no balance and no slips, 全て keeps them; the three orders
+    ' 取引有のみ drops customers with no balance and no slips, 全て keeps them within the store range; the three orders
     <Fact>
     Public Sub F8_PrintConditionAndOrder()
         If Not InProgram() Then Return
@@ -103,6 +113,19 @@ Public Class LedgerTests
         Ui(Sub() gFrmプリント範囲.rbn1_2.Checked = True)
         Dim strName() As String = {"山田商店", "青木工務店", "中村食品", "佐藤建設", "伊藤電機", "渡辺物産"}
         Assert.Equal(strName.Select(Function(n, i) New With {n, .Cd = CStr(1001 + i)}).OrderBy(Function(x) x.n, StringComparer.CurrentCulture).Select(Function(x) x.Cd).ToArray(), fncOrder())
+        ' 全て over store 2 only, in code order: every customer under that store, none under another
+        Ui(Sub()
+               gFrmプリント範囲.rbn1_1.Checked = True
+               gFrmプリント範囲.txt店舗From.Text = "2"
+               gFrmプリント範囲.txt店舗To.Text = "2"
+           End Sub)
+        Assert.Equal({"2,駅前店,1001,山田商店,前残,,,,,,,,,3300,,",
+                      "2,駅前店,1001,山田商店,伝票計,20261115,202,32,振込入金,,0,0,5000,-1700,,",
+                      "2,駅前店,1002,青木工務店,前残,,,,,,,,,0,,",
+                      "2,駅前店,1002,青木工務店,伝票計,20261118,211,33,手形入金,,0,0,8800,-8800,,",
+                      "2,駅前店,1003,中村食品,前残,,,,,,,,,0,,", "2,駅前店,1004,佐藤建設,前残,,,,,,,,,0,,",
+                      "2,駅前店,1005,伊藤電機,前残,,,,,,,,,0,,", "2,駅前店,1006,渡辺物産,前残,,,,,,,,,0,,"},
+                     Csv("0", "2026/11/01", "2026/11/30", True, False, False).Skip(2).ToArray())
     End Sub
 
     ' The errors the code checks, with the save dialog's statuses

@@ -66,7 +66,7 @@ Public Class ReportTests
         Assert.Null(Ui(Function() OpenForm(Of mFrmRptPrint)(Function(f) f.Visible)))
     End Sub
 
-    ' F6 prints on the default queue while neither the report nor the settings name a printer
+    ' F6 prints A4 landscape on the default queue while neither the report nor the settings name a printer
     <Fact>
     Public Sub F6_PrintsTheSamePagesOnThePrinter()
         If Not InProgram() Then Return
@@ -77,6 +77,7 @@ Public Class ReportTests
         Dim strJob() As String = Printed(strBefore)
         Assert.Equal("PDF", strJob(0))
         Assert.Equal(4, Pages(strJob(1)))
+        Assert.Matches("Page size: +84\d[.\d]* x 59\d[.\d]* pts \(A4\)", Run("pdfinfo", """" & strJob(1) & """"))
     End Sub
 
     <Fact>

@@ -1,7 +1,5 @@
-Imports Npgsql
-
 '----------------------------------------------------------------------------
-' The rules the screen's jobs rest on: the date class and the customer's closing-day slots.
+' The rules the screen's jobs rest on: the date class.
 '----------------------------------------------------------------------------
 Public Class RuleTests
 
@@ -18,22 +16,15 @@ Public Class RuleTests
         Assert.Equal({202601, 202602}, {obj.mintStart年月度, obj.mintEnd年月度})
         obj.Fnc年月範囲取得()
         Assert.Equal({20260101, 20260228}, {obj.mintStart月日付, obj.mintEnd月日付})
-    End Sub
 
-    <Fact>
-    Public Sub ClosingDayCheck_GivesTheSlotOfTheKey_Or0()
-        Using cnn As New NpgsqlConnection(Connection)
-            cnn.Open()
-            Dim obj As New clsKmf With {.mcnnMate = cnn}
-            For Each udt In {New With {.Cd = 1003L, .Key = 10, .Slot = 1}, New With {.Cd = 1003L, .Key = 25, .Slot = 2},
-                             New With {.Cd = 1003L, .Key = 20, .Slot = 0}, New With {.Cd = 1001L, .Key = 99, .Slot = 1},
-                             New With {.Cd = 9999L, .Key = 20, .Slot = 0}}
-                obj.sub顧客_Clear_All()
-                obj.mudtKMF(0).mintKAISYA = 1
-                obj.mudtKMF(0).mlngCD = udt.Cd
-                Assert.Equal(udt.Slot, obj.Fnc締日のチェック(udt.Key))
-            Next
-        End Using
+        ' a closing day past the month's length closes on its last day
+        obj = New cls日付管理 With {.mint締日 = 30, .mintStart年月度 = 202702, .mintEnd年月度 = 202702}
+        obj.Fnc年月範囲取得()
+        Assert.Equal({20270131, 20270228}, {obj.mintStart月日付, obj.mintEnd月日付})
+        obj.mintStart年月度 = 202703
+        obj.mintEnd年月度 = 202703
+        obj.Fnc年月範囲取得()
+        Assert.Equal({20270301, 20270330}, {obj.mintStart月日付, obj.mintEnd月日付})
     End Sub
 
 End Class

@@ -8,8 +8,10 @@ Public Class StartTests
 
     <Fact>
     Public Sub Start_ShowsTheScreenWithHeaderFooterAndSettings()
-        If Not InProgram() Then Return
+        If Not InProgram("2,1001,,4,5,6") Then Return
         Start()
+        ' the first five comma-separated arguments are kept
+        Assert.Equal({"2", "1001", "", "4", "5"}, gudtCommandData.Skip(1).Select(Function(c) c.mstrConnand).ToArray())
         Assert.Equal("MT0904A売掛元帳", Ui(Function() gFrmプリント範囲.Text))
         Dim strHead() As String = gFrmプリント範囲.CntHP.mcntHP_NAME
         Assert.Equal({"売掛元帳", "サンプル商事", "Ver 1.0.0.0", "店舗番号:", "1", "端末番号:", "1", "担当者:", "00001"}, strHead.Take(9).ToArray())
@@ -105,6 +107,16 @@ Public Class StartTests
                 Assert.StartsWith("入力エラー", FooterMessage())
                 Key(Keys.F3)
             Next
+            ' F5 refuses a bad field and moves there with its error, wherever the focus was
+            Ui(Sub()
+                   .txt店舗From.Focus()
+                   .txt店舗From.Text = ""
+                   .txt得意先From.Focus()
+               End Sub)
+            Key(Keys.F5)
+            Assert.Same(.txt店舗From, Ui(Function() .ActiveControl))
+            Assert.Equal("入力エラー　店舗を設定してください。　０－９９９９９", FooterMessage())
+            Key(Keys.F3)
             Ui(Sub()
                    .txt日付To.Focus()
                    .txt日付To.Text = "20261105"

@@ -8,8 +8,9 @@ Imports Npgsql
 '----------------------------------------------------------------------------
 ' Runs a test inside the program as its Main starts it. The test host's own path is not the
 ' program's folder, where it looks for INI\, so each such test starts this assembly again as a
-' child process from the output folder (mono MT0904A.Tests.exe Class.Method), which runs the test's
-' body against the live forms and fails with the body's exception.
+' child process from the output folder (mono MT0904A.Tests.exe, the test's Class.Method in
+' MT0904A_TEST, the command line left to the program), which runs the test's body against the
+' live forms and fails with the body's exception.
 '----------------------------------------------------------------------------
 Public Module TestApp
 
@@ -24,15 +25,15 @@ Public Module TestApp
     Private Sub _exit(ByVal intCode As Integer)
     End Sub
 
-    Public Sub Main(ByVal args() As String)
-        Dim intCode As Integer = RunChild(args)
+    Public Sub Main()
+        Dim intCode As Integer = RunChild(Environment.GetEnvironmentVariable("MT0904A_TEST"))
         Console.Out.Flush()
         _exit(intCode)
     End Sub
 
-    Private Function RunChild(ByVal args() As String) As Integer
+    Private Function RunChild(ByVal strTest As String) As Integer
         mblnChild = True
-        Dim strName() As String = args(0).Split("."c)
+        Dim strName() As String = strTest.Split("."c)
         Dim typ As Type = GetType(TestApp).Assembly.GetType("MT0904A.Tests." & strName(0))
         Try
             typ.GetMethod(strName(1)).Invoke(Activator.CreateInstance(typ), Nothing)
@@ -43,13 +44,14 @@ Public Module TestApp
         End Try
     End Function
 
-    ' In the test host: runs the calling test in a child and returns False. In the child: True.
-    Public Function InProgram() As Boolean
+    ' In the test host: runs the calling test in a child, with the program's arguments, and returns False. In the child: True.
+    Public Function InProgram(Optional ByVal strArgs As String = "") As Boolean
         If mblnChild Then Return True
         Dim mth As MethodBase = New StackFrame(1).GetMethod()
-        Dim psi As New ProcessStartInfo("mono", "--debug """ & Path.Combine(Folder, "MT0904A.Tests.exe") & """ " & mth.DeclaringType.Name & "." & mth.Name) With {
+        Dim psi As New ProcessStartInfo("mono", "--debug """ & Path.Combine(Folder, "MT0904A.Tests.exe") & """ " & strArgs) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = Folder}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("MT0904A_TEST") = mth.DeclaringType.Name & "." & mth.Name
         Using prc As Process = Process.Start(psi)
             Dim tskErr = prc.StandardError.ReadToEndAsync()
             Dim strOut As String = prc.StandardOutput.ReadToEnd() & tskErr.Result
@@ -122,9 +124,11 @@ Public Module TestApp
             End Sub))
     End Sub
 
-    ' A key pressed on the screen, as its KeyDown gets it (the screen previews every key)
+    ' A key pressed on the screen, as its KeyDown gets it (the screen previews every key); returns
+    ' when the key is done or waits in a dialog
     Public Sub Key(ByVal keyData As Keys)
-        Ui(Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(gFrmプリント範囲, {New KeyEventArgs(keyData)}))
+        gFrmプリント範囲.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(gFrmプリント範囲, {New KeyEventArgs(keyData)})))
+        Ui(Sub() Return)
     End Sub
 
     ' Presses the key and waits until the screen takes input again
