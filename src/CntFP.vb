@@ -22,6 +22,7 @@ Public Class CntFP
 
     Public Sub New()
         Me.Dock = DockStyle.Bottom
+        Me.TabStop = False
         Me.Height = 84
         mlblMsg.SetBounds(4, 2, 700, 20)
         mpgbBar.SetBounds(710, 2, 300, 18)

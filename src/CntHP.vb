@@ -8,6 +8,7 @@ Public Class CntHP
 
     Public Sub New()
         Me.Dock = DockStyle.Top
+        Me.TabStop = False                  '最初の項目へフォーカスを渡す
         Me.Height = 56
         Me.BackColor = Color.Navy
         Me.ForeColor = Color.White

@@ -75,8 +75,8 @@ Public Class StartTests
             Assert.Equal("本店", Ui(Function() CStr(.cbo店舗From.Items(0))).Substring(6))
             ' the defaults that Shown sets
             Assert.Equal({False, True, False, True, True}, Ui(Function() New Boolean() {.chk1_1.Checked, .chk1_2.Checked, .chk2_1.Checked, .rbn1_1.Checked, .rbn2_1.Checked}))
-            ' the guide on focus, Enter to the next field in Index order, the store name on leaving
-            Ui(Sub() .txt店舗From.Focus())
+            ' the first field takes the focus with its guide, Enter to the next field in Index order, the store name on leaving
+            Assert.Same(.txt店舗From, Ui(Function() .ActiveControl))
             Assert.Equal("店舗を設定してください。　０－９９９９９", FooterMessage())
             Ui(Sub() .txt店舗From.Text = "2")
             Key(Keys.Enter)
