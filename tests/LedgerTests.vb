@@ -25,6 +25,11 @@ Public Class LedgerTests
                End Sub)
         End With
         Press(8)
+        Return Saved()
+    End Function
+
+    ' Answers the save dialog of F8 and returns the written file's lines
+    Private Function Saved() As String()
         AnswerSave(mstrCsv)
         WaitFor(Function() FooterMessage() = "処理を終了しました。")
         Return File.ReadAllLines(mstrCsv, Encoding.GetEncoding("Shift_JIS"))
@@ -79,9 +84,7 @@ Public Class LedgerTests
                gFrmプリント範囲.txtレポートFrom.Text = "31"
            End Sub)
         Key(Keys.F8)
-        AnswerSave(mstrCsv)
-        WaitFor(Function() FooterMessage() = "処理を終了しました。")
-        Assert.Equal({"1001", "1005", "1006"}, File.ReadAllLines(mstrCsv, Encoding.GetEncoding("Shift_JIS")).Skip(2).Select(Function(l) l.Split(","c)(2)).Distinct().ToArray())
+        Assert.Equal({"1001", "1005", "1006"}, Saved().Skip(2).Select(Function(l) l.Split(","c)(2)).Distinct().ToArray())
     End Sub
 
     Private Sub Customers(ByVal strFrom As String, ByVal strTo As String)
