@@ -367,6 +367,8 @@ Public Class Frmプリント範囲
     ' 担当者番号の変更（0～99999）
     Private Sub sub担当者_Input()
         Dim strData As String = InputBox("担当者番号を入力してください。（0～99999）", Me.Text, Format(glngIni担当者, "00000")).Trim
+        CntFP.mcntFPblnShift = False        '入力ボックスが閉じたら Shift なしのキーを表示（Shift の KeyUp は入力ボックスが受けた）
+        CntFP.cntsubFP_Disp(1)
         If strData = "" Then Exit Sub
         If FncNum_Check(strData, 0, 99999) Then
             glngIni担当者 = CLng(strData)

@@ -1015,7 +1015,8 @@ Public Class mFrmMT0904A
                     frm = New FrmMT0904A_設定()
                     frm.ShowDialog()
                     frm = Nothing
-                    ' The footer is redrawn after the settings dialog closes.
+                    ' The footer is redrawn without Shift after the settings dialog closes (Shift's key-up went to the dialog).
+                    .CntFP.mcntFPblnShift = False
                     .CntFP.cntsubFP_Disp(1)
 
                 Case 1   'End

@@ -120,6 +120,7 @@ Public Class ReportTests
                frm.btnOK.PerformClick()
            End Sub)
         WaitFor(Function() Ui(Function() Not frm.Visible))
+        AssertButton5Shows()
         Assert.Contains("<Xmlプリンター>LEDGER</Xmlプリンター>", File.ReadAllText(ScreenFile, Text.Encoding.GetEncoding("Shift_JIS")))
         Dim strBefore() As String = PrintedFiles()
         PressAndWait(6)

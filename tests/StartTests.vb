@@ -183,6 +183,7 @@ Public Class StartTests
                CloseAndDispose(frm)
            End Sub)
         WaitFor(Function() gFrmプリント範囲.CntHP.mcntHP_NAME(8) = "00123")
+        AssertButton5Shows()
         Press(1)
         Assert.True(Ended())
         Assert.Contains("<Xml担当者>00123</Xml担当者>", File.ReadAllText(IniFile, Text.Encoding.GetEncoding("Shift_JIS")))

@@ -109,19 +109,30 @@ Public Module TestApp
         gFrmプリント範囲.Invoke(act)
     End Sub
 
-    ' Clicks the footer's button of key n (13～24 with Shift held) and returns at once
+    ' Clicks the footer's button of key n (13～24 with Shift held) and returns at once; Shift's
+    ' key-up is left out, as it goes to the dialog that the key opens
     Public Sub Press(ByVal intKey As Integer)
         gFrmプリント範囲.BeginInvoke(New Action(
             Sub()
-                With gFrmプリント範囲.CntFP
-                    .mcntFPblnShift = intKey > 12
-                    .cntsubFP_Disp(1)
-                    Dim btn As Button = .Controls.OfType(Of Button)().First(Function(b) CInt(b.Tag) = (intKey - 1) Mod 12 + 1)
-                    btn.PerformClick()
-                    .mcntFPblnShift = False
-                    .cntsubFP_Disp(1)
-                End With
+                gFrmプリント範囲.CntFP.mcntFPblnShift = intKey > 12
+                gFrmプリント範囲.CntFP.cntsubFP_Disp(1)
             End Sub))
+        Click((intKey - 1) Mod 12 + 1)
+    End Sub
+
+    ' Clicks footer button n as the mouse does, with Shift as the footer shows it, and returns at once
+    Public Sub Click(ByVal intButton As Integer)
+        gFrmプリント範囲.BeginInvoke(New Action(
+            Sub() gFrmプリント範囲.CntFP.Controls.OfType(Of Button)().First(Function(b) CInt(b.Tag) = intButton).PerformClick()))
+    End Sub
+
+    ' After a dialog of a Shift key: a click on footer button 5 must open the preview (表示), not 設定
+    Public Sub AssertButton5Shows()
+        Click(5)
+        Dim frm As Form = WaitDialog(Function(f) TypeOf f Is mFrmRptPrint OrElse TypeOf f Is FrmMT0904A_設定)
+        Assert.IsType(Of mFrmRptPrint)(frm)
+        Ui(Sub() Controls(frm).OfType(Of Button).First().PerformClick())
+        WaitFor(Function() Ui(Function() Not frm.Visible AndAlso gFrmプリント範囲.Visible))
     End Sub
 
     ' A key pressed on the screen, as its KeyDown gets it (the screen previews every key); returns
