@@ -715,10 +715,12 @@ Public Class mFrmMT0904A
         Dim strNm As String = ""
 
         With gFrmプリント範囲
-            ' The store item is forced on for the name lookup.
+            ' The store item is forced on for the name lookup. The dialog shares gudt項目Data, so
+            ' its flag is kept aside to be put back.
+            Dim intFlag As Integer = .gudt項目Data(1).mintFlag
             .gudt項目Data(1).mintFlag = 1
             strNm = .fncTenpo_Nm_Get(intCd)
-            .gudt項目Data(1).mintFlag = gudt項目Data(1).mintFlag
+            .gudt項目Data(1).mintFlag = intFlag
         End With
 
         Return strNm
@@ -2244,6 +2246,8 @@ Public Class mFrmMT0904A
                     ' Opening balances are read before slips. sub前残行のチェック then only fills in
                     ' customers that had no balance row.
                     sub前残高取得()
+                    ' A failed query has shown its error and set the count to 0; nothing more is read.
+                    If gFrm買掛売掛明細.gblnCancel Then Exit Sub
 
                     '売掛伝票(合計)取得
                     'データー取得処理
@@ -2251,6 +2255,7 @@ Public Class mFrmMT0904A
                     .CntFP.cntsubFP_Disp(6)    '実行中の進捗バー表示
                     .CntFP.Refresh()
                     sub伝票合計取得()
+                    If gFrm買掛売掛明細.gblnCancel Then Exit Sub
 
                     'データー取得処理
                     .CntFP.mcntFPintPbar(1) = 5
@@ -2261,6 +2266,7 @@ Public Class mFrmMT0904A
                     ' CSV and filter code depend on that.
                     If gblnItem = True Then '商品明細含めで処理
                         sub伝票明細取得()
+                        If gFrm買掛売掛明細.gblnCancel Then Exit Sub
                     End If
                     'データー取得処理
                     .CntFP.mcntFPintPbar(1) = 6

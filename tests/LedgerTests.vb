@@ -158,20 +158,25 @@ Public Class LedgerTests
         Directory.Delete(mstrCsv & ".d.csv")
     End Sub
 
-    ' A query that fails sets gblnCancel, and the caller shows its error message
+    ' A query that fails (the balance query first, then only the detail query) sets gblnCancel, the
+    ' caller shows its error message once, and no partial ledger is written
     <Fact>
     Public Sub QueryFailure_ShowsTheErrorMessage()
         If Not InProgram() Then Return
         Start()
         Ui(Sub() gFrmプリント範囲.chk2_1.Checked = True)
-        Sql("ALTER TABLE URTZM RENAME TO URTZM_X")
-        Try
-            Press(8)
-            Assert.Equal("エラーが発生しましたので、処理を中止してください。", AnswerMsgBox())
-            Assert.True(gFrm買掛売掛明細.gblnCancel)
-        Finally
-            Sql("ALTER TABLE URTZM_X RENAME TO URTZM")
-        End Try
+        For Each strTable In {"URTZT", "URTZM"}
+            Sql("ALTER TABLE " & strTable & " RENAME TO " & strTable & "_X")
+            Try
+                Press(8)
+                Assert.Equal("エラーが発生しましたので、処理を中止してください。", AnswerMsgBox())
+                Threading.Thread.Sleep(1000)
+                Assert.Null(Ui(Function() OpenForm(Of Form)(Function(f) f IsNot gFrmプリント範囲 AndAlso f.Visible AndAlso f.Modal)))
+                Assert.True(gFrm買掛売掛明細.gblnCancel)
+            Finally
+                Sql("ALTER TABLE " & strTable & "_X RENAME TO " & strTable)
+            End Try
+        Next
     End Sub
 
     ' After a saved CSV, F1 keeps its folder; with CSV_WRITE_Last 1 the next dialog opens there
