@@ -5,7 +5,11 @@
 set -e
 here=$(cd "$(dirname "$0")" && pwd)
 ver=$(ls /etc/postgresql | sort -n | tail -1)
-pg_ctlcluster "$ver" main status >/dev/null 2>&1 || pg_ctlcluster "$ver" main start
+if ! pg_isready -q; then
+  # A pid file left in the machine's image can name a live process of another program.
+  pgrep -x postgres >/dev/null || rm -f "/var/lib/postgresql/$ver/main/postmaster.pid" /var/run/postgresql/.s.PGSQL.*
+  pg_ctlcluster "$ver" main start
+fi
 su postgres -c "psql -q -v ON_ERROR_STOP=1" <<'SQL'
 SET client_min_messages = warning;
 DROP DATABASE IF EXISTS mt0904a;
