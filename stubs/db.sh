@@ -6,8 +6,9 @@ set -e
 here=$(cd "$(dirname "$0")" && pwd)
 ver=$(ls /etc/postgresql | sort -n | tail -1)
 if ! pg_isready -q; then
-  # A pid file left in the machine's image can name a live process of another program.
-  pgrep -x postgres >/dev/null || rm -f "/var/lib/postgresql/$ver/main/postmaster.pid" /var/run/postgresql/.s.PGSQL.*
+  # Lock files left by a killed server can name a live process of another program, or the
+  # server's own zombie that nothing has reaped yet: neither serves, so only a running postgres counts.
+  ps -C postgres -o stat= | grep -qv '^Z' || rm -f "/var/lib/postgresql/$ver/main/postmaster.pid" /var/run/postgresql/.s.PGSQL.*
   pg_ctlcluster "$ver" main start
 fi
 su postgres -c "psql -q -v ON_ERROR_STOP=1" <<'SQL'
