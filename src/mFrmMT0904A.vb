@@ -144,7 +144,7 @@ Public Class mFrmMT0904A
         gintIni端末 = CInt(gobjCommDB.Xml初期設定.Xml端末)
         gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称
         glngIni担当者 = CLng(gobjCommDB.Xml初期設定.Xml担当者)
-        gintInt複数起動 = CInt(gobjCommDB.Xml初期設定.Xml複数起動)
+        gintIni複数起動 = CInt(gobjCommDB.Xml初期設定.Xml複数起動)
         gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
         gstrIniCSV_READ_PATH = gobjCommDB.Xml初期設定.XmlCSV_READ_PATH
         gstrIniCSV_READ_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast
@@ -373,18 +373,18 @@ Public Class mFrmMT0904A
             If .gudtラジオボックス項目Data(2).mintFlag = 1 Then
                 ' = Nothing is also true for an empty string, so a missing first argument selects
                 ' option 6 as well.
-                If gudtCommandData(1).mstrConnand = Nothing Then
+                If gudtCommandData(1).mstrCommand = Nothing Then
                     .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
                 Else
-                    If IsNumeric(gudtCommandData(1).mstrConnand) = False Then
+                    If IsNumeric(gudtCommandData(1).mstrCommand) = False Then
                         .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
                     Else
-                        If CInt(gudtCommandData(1).mstrConnand) = 0 Then
+                        If CInt(gudtCommandData(1).mstrCommand) = 0 Then
                             .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
                         Else
                             ' 0, anything above 6 or a non-number selects option 6; 1 to 6 select
                             ' the matching option.
-                            Select Case CInt(gudtCommandData(1).mstrConnand)
+                            Select Case CInt(gudtCommandData(1).mstrCommand)
                                 Case 1
                                     .gudtラジオボックス項目Data(2).mblnchkNm1_Chk = True
                                 Case 2
@@ -565,15 +565,15 @@ Public Class mFrmMT0904A
         For intI = 0 To strData.GetUpperBound(0)
             Select Case intI
                 Case 0
-                    gudtCommandData(1).mstrConnand = strData(0)
+                    gudtCommandData(1).mstrCommand = strData(0)
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)
+                    gudtCommandData(2).mstrCommand = strData(1)
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)
+                    gudtCommandData(3).mstrCommand = strData(2)
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)
+                    gudtCommandData(4).mstrCommand = strData(3)
                 Case 4
-                    gudtCommandData(5).mstrConnand = strData(4)
+                    gudtCommandData(5).mstrCommand = strData(4)
             End Select
         Next
 
@@ -2094,7 +2094,7 @@ Public Class mFrmMT0904A
     '----------------------------------------------------------------------------
     ' 機能：共通項目部分作成
     '----------------------------------------------------------------------------
-    Private Sub sub売掛売掛明細_共通項目作成()
+    Private Sub sub買掛売掛明細_共通項目作成()
 
         With gFrm買掛売掛明細
 
@@ -2439,7 +2439,7 @@ Public Class mFrmMT0904A
 
             .gParaヒント(7).strHinto = " /* +INDEX(sitzt_idx_1) */ "
 
-            Call sub売掛売掛明細_共通項目作成()
+            Call sub買掛売掛明細_共通項目作成()
 
             .gPara基本(2).intGroup = 0  '
             .gPara基本(4).intGroup = 1  '
@@ -2507,7 +2507,7 @@ Public Class mFrmMT0904A
 
             .gParaヒント(5).strHinto = " /* +INDEX(urtzt_idx_1) */ "
 
-            Call sub売掛売掛明細_共通項目作成()
+            Call sub買掛売掛明細_共通項目作成()
 
             .gPara基本(2).intGroup = 0
             .gPara基本(4).intGroup = 1
@@ -2582,7 +2582,7 @@ Public Class mFrmMT0904A
 
             .gParaヒント(6).strHinto = " /* +INDEX(sitzM_idx_1) */ "
 
-            Call sub売掛売掛明細_共通項目作成()
+            Call sub買掛売掛明細_共通項目作成()
 
             .gPara基本(2).intGroup = 0  '
             .gPara基本(4).intGroup = 1  '

@@ -11,7 +11,7 @@ Public Class StartTests
         If Not InProgram("2,1001,,4,5,6") Then Return
         Start()
         ' the first five comma-separated arguments are kept
-        Assert.Equal({"2", "1001", "", "4", "5"}, gudtCommandData.Skip(1).Select(Function(c) c.mstrConnand).ToArray())
+        Assert.Equal({"2", "1001", "", "4", "5"}, gudtCommandData.Skip(1).Select(Function(c) c.mstrCommand).ToArray())
         Assert.Equal("MT0904A売掛元帳", Ui(Function() gFrmプリント範囲.Text))
         Dim strHead() As String = gFrmプリント範囲.CntHP.mcntHP_NAME
         Assert.Equal({"売掛元帳", "サンプル商事", "Ver 1.0.0.0", "店舗番号:", "1", "端末番号:", "1", "担当者:", "00001"}, strHead.Take(9).ToArray())
