@@ -1029,7 +1029,7 @@ Public Class mFrmMT0904A
 
                     ' The dialog closes first; Shown then closes this hidden main form, which ends the
                     ' program (closing it here, inside the dialog's loop, leaves Mono's main loop running).
-                    CType(gFrmプリント範囲, Form).Close()
+                    gFrmプリント範囲.Close()
 
                 Case 5  '表示
                     If Fnc実行条件チェック() = True Then
@@ -1183,7 +1183,6 @@ Public Class mFrmMT0904A
     End Function
 
     Private Sub subＣＳＶ書出処理()
-        Dim strFILE_Name As String
 
         'ファイル書出　処理中です。しばらくお待ちください。
         If gobjCommDB.FncGET_MSG(26, 26) Then
@@ -1208,7 +1207,6 @@ Public Class mFrmMT0904A
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".CSV"
         'ファイル選択ダイアログ表示
         gobjCommDB.pfcCSV_Write_Main()
-        strFILE_Name = gobjCommDB.mstrCSV_Write_File_Name
 
         '戻り値によって、処理を振分
         Select Case gobjCommDB.mintCSV_Write_Status
@@ -2128,7 +2126,6 @@ Public Class mFrmMT0904A
     End Sub
 
     Private Function subPDFFile_Out() As Integer
-        Dim strFILE_Name As String
         Dim intRetCode As Integer
 
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "ＰＤＦ書出し"
@@ -2142,7 +2139,6 @@ Public Class mFrmMT0904A
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"
         'ファイル選択ダイアログ表示
         gobjCommDB.pfcCSV_Write_Main()
-        strFILE_Name = gobjCommDB.mstrCSV_Write_File_Name
 
         intRetCode = gobjCommDB.mintCSV_Write_Status
 
@@ -2191,7 +2187,6 @@ Public Class mFrmMT0904A
         Dim dataview As DataView
         Dim KEY_STR As String = "TENPO , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
         mintStepCo = 1  'ステップカウントに１
-        Dim SortKey As New SortType
 
         '----------------------------
         '-   並び順の確定
