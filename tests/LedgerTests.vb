@@ -1,7 +1,7 @@
 Imports System.Text
 
 '----------------------------------------------------------------------------
-' Issue "The ledger query and F8 ＣＳＶ": the ledger as the CSV shows it, through the program.
+' The ledger query and F8 ＣＳＶ: the ledger as the CSV shows it, through the program.
 '----------------------------------------------------------------------------
 Public Class LedgerTests
 

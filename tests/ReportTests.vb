@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 '----------------------------------------------------------------------------
-' Issue "F5 表示, F6 即印字, F7 ＰＤＦ and Shift+F5 設定": the report, through the program.
+' F5 表示, F6 即印字, F7 ＰＤＦ and Shift+F5 設定: the report, through the program.
 ' The November ledger of the store total runs to 4 pages with detail lines and 2 without.
 '----------------------------------------------------------------------------
 Public Class ReportTests

@@ -1,8 +1,8 @@
 Imports System.Threading
 
 '----------------------------------------------------------------------------
-' Issue "Build, CI and start": the start, the screen definition, the screen, the closing day, the
-' store lock and the staff number, each through the program as Main starts it.
+' The start, the screen definition, the screen, the closing day, the store lock and the staff
+' number, each through the program as Main starts it.
 '----------------------------------------------------------------------------
 Public Class StartTests
 
