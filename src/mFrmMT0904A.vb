@@ -1113,18 +1113,15 @@ Public Class mFrmMT0904A
     End Sub
 
     Private Function Fnc実行条件チェック() As Boolean
-        Dim blnRet As Boolean = True
         Dim intCnt As Integer
 
         Dim lngCCD_From As Long
         Dim lngCCD_To As Long
-        Dim strItem As String
 
         ' The customer range boxes must hold numeric text; CLng throws on anything else. This
         ' conversion runs before the error flag below is checked.
         lngCCD_From = CLng(gFrmプリント範囲.txt得意先From.Text)
         lngCCD_To = CLng(gFrmプリント範囲.txt得意先To.Text)
-        strItem = Replace(gFrmプリント範囲.lbl得意先.Text, "*", "")
 
         '項目チェック
         If gFrmプリント範囲.mblnERR_On Then
@@ -1178,7 +1175,7 @@ Public Class mFrmMT0904A
             End If
         End With
 
-        Return blnRet
+        Return True
 
     End Function
 
@@ -1293,14 +1290,10 @@ Public Class mFrmMT0904A
 
     Private Function fncCSV_Write_Item() As Boolean
         Dim strWork As String
-        Dim intColCount As Integer
         Dim intCW As Integer
-        Dim decCWTOT As Decimal
         Dim decZan As Decimal
 
-        intColCount = gdtbMain.Columns.Count
         intCW = 0
-        decCWTOT = 0
         gFrmプリント範囲.CntFP.mcntFPintPbar(0) = gdtbMain.Rows.Count
         gFrmプリント範囲.CntFP.mcntFPintPbar(1) = intCW
         ' True unless a line write fails, which returns False at once.
